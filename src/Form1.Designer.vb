@@ -29,9 +29,11 @@ Partial Class Form1
         Me.ProductID = New System.Windows.Forms.DataGridViewTextBoxColumn()
         Me.Product = New System.Windows.Forms.DataGridViewTextBoxColumn()
         Me.KeyID = New System.Windows.Forms.DataGridViewTextBoxColumn()
+        Me.Blink = New System.Windows.Forms.DataGridViewCheckBoxColumn()
         Me.btnGetInfo = New System.Windows.Forms.Button()
         Me.btnExit = New System.Windows.Forms.Button()
         Me.btnDriverInfo = New System.Windows.Forms.Button()
+        Me.btnUpdate = New System.Windows.Forms.Button()
         CType(Me.DataGridView1, System.ComponentModel.ISupportInitialize).BeginInit()
         Me.SuspendLayout()
         '
@@ -54,7 +56,7 @@ Partial Class Form1
         DataGridViewCellStyle1.WrapMode = System.Windows.Forms.DataGridViewTriState.[True]
         Me.DataGridView1.ColumnHeadersDefaultCellStyle = DataGridViewCellStyle1
         Me.DataGridView1.ColumnHeadersHeightSizeMode = System.Windows.Forms.DataGridViewColumnHeadersHeightSizeMode.AutoSize
-        Me.DataGridView1.Columns.AddRange(New System.Windows.Forms.DataGridViewColumn() {Me.ProductID, Me.Product, Me.KeyID})
+        Me.DataGridView1.Columns.AddRange(New System.Windows.Forms.DataGridViewColumn() {Me.ProductID, Me.Product, Me.KeyID, Me.Blink})
         DataGridViewCellStyle2.Alignment = System.Windows.Forms.DataGridViewContentAlignment.MiddleLeft
         DataGridViewCellStyle2.BackColor = System.Drawing.SystemColors.Window
         DataGridViewCellStyle2.Font = New System.Drawing.Font("Meiryo UI", 12.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(128, Byte))
@@ -107,6 +109,14 @@ Partial Class Form1
         Me.KeyID.ReadOnly = True
         Me.KeyID.Width = 135
         '
+        'Blink
+        '
+        Me.Blink.AutoSizeMode = System.Windows.Forms.DataGridViewAutoSizeColumnMode.AllCells
+        Me.Blink.HeaderText = "点滅"
+        Me.Blink.MinimumWidth = 6
+        Me.Blink.Name = "Blink"
+        Me.Blink.Width = 60
+        '
         'btnGetInfo
         '
         Me.btnGetInfo.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Left), System.Windows.Forms.AnchorStyles)
@@ -140,11 +150,23 @@ Partial Class Form1
         Me.btnDriverInfo.Text = "ドライバ確認"
         Me.btnDriverInfo.UseVisualStyleBackColor = True
         '
+        'btnUpdate
+        '
+        Me.btnUpdate.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Left), System.Windows.Forms.AnchorStyles)
+        Me.btnUpdate.Font = New System.Drawing.Font("Meiryo UI", 16.2!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(128, Byte))
+        Me.btnUpdate.Location = New System.Drawing.Point(12, 303)
+        Me.btnUpdate.Name = "btnUpdate"
+        Me.btnUpdate.Size = New System.Drawing.Size(190, 60)
+        Me.btnUpdate.TabIndex = 4
+        Me.btnUpdate.Text = "ドライバ更新"
+        Me.btnUpdate.UseVisualStyleBackColor = True
+        '
         'Form1
         '
         Me.AutoScaleDimensions = New System.Drawing.SizeF(8.0!, 15.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
-        Me.ClientSize = New System.Drawing.Size(866, 303)
+        Me.ClientSize = New System.Drawing.Size(866, 375)
+        Me.Controls.Add(Me.btnUpdate)
         Me.Controls.Add(Me.btnDriverInfo)
         Me.Controls.Add(Me.btnExit)
         Me.Controls.Add(Me.btnGetInfo)
@@ -160,7 +182,9 @@ Partial Class Form1
     Friend WithEvents btnGetInfo As Button
     Friend WithEvents btnExit As Button
     Friend WithEvents btnDriverInfo As Button
+    Friend WithEvents btnUpdate As Button
     Friend WithEvents ProductID As DataGridViewTextBoxColumn
     Friend WithEvents Product As DataGridViewTextBoxColumn
     Friend WithEvents KeyID As DataGridViewTextBoxColumn
+    Friend WithEvents Blink As DataGridViewCheckBoxColumn
 End Class

@@ -408,7 +408,7 @@ Public Class Form1
 
     End Sub
 
-    Private Sub btnUpdate_Click(sender As Object, e As EventArgs)
+    Private Sub btnUpdate_Click(sender As Object, e As EventArgs) Handles btnUpdate.Click
         Dim pathStr As String = Application.StartupPath
         Dim fi1 As FileInfo = New FileInfo(pathStr & "\data\hasp.bin")
         '拡張子を変更してコピー
