@@ -30,7 +30,7 @@ Namespace Global.System.ServiceProcess
                 Dim pidFile As String = Path.Combine(register, serviceName & ".pid")
                 ' A process that has ended but was not reaped stays in /proc with the state Z.
                 Dim stat As String = If(File.Exists(pidFile), "/proc/" & File.ReadAllText(pidFile).Trim() & "/stat", "")
-                If stat <> "" AndAlso File.Exists(stat) AndAlso Not File.ReadAllText(stat).Contains(") Z ") Then
+                If File.Exists(stat) AndAlso Not File.ReadAllText(stat).Contains(") Z ") Then
                     Return ServiceControllerStatus.Running
                 End If
                 Return ServiceControllerStatus.Stopped
