@@ -131,7 +131,7 @@ Public Class Form1
                     Dim pathStr As String = Application.StartupPath
                     Dim fi1 As FileInfo = New FileInfo(pathStr & "\data\hasp.bin")
                     '拡張子を変更してコピー
-                    Dim fi2 As FileInfo = fi1.CopyTo(pathStr & "\data\haspdinst.exe")
+                    Dim fi2 As FileInfo = fi1.CopyTo(pathStr & "\data\haspdinst.exe", True)
                     RunAs(pathStr & "\data\haspdinst.exe", "-i -v")
                     ' The copy can be deleted here because RunAs has already waited for the
                     ' installer to exit.
@@ -396,7 +396,7 @@ Public Class Form1
                     Dim pathStr As String = Application.StartupPath
                     Dim fi1 As FileInfo = New FileInfo(pathStr & "\data\hasp.bin")
                     '拡張子を変更してコピー
-                    Dim fi2 As FileInfo = fi1.CopyTo(pathStr & "\data\haspdinst.exe")
+                    Dim fi2 As FileInfo = fi1.CopyTo(pathStr & "\data\haspdinst.exe", True)
                     RunAs(pathStr & "\data\haspdinst.exe", "-i -v")
                     fi2.Delete()
                     getHaspInfomation()
@@ -412,7 +412,7 @@ Public Class Form1
         Dim pathStr As String = Application.StartupPath
         Dim fi1 As FileInfo = New FileInfo(pathStr & "\data\hasp.bin")
         '拡張子を変更してコピー
-        Dim fi2 As FileInfo = fi1.CopyTo(pathStr & "\data\haspdinst.exe")
+        Dim fi2 As FileInfo = fi1.CopyTo(pathStr & "\data\haspdinst.exe", True)
         RunAs(pathStr & "\data\haspdinst.exe", "-r -purge")
         RunAs(pathStr & "\data\haspdinst.exe", "-i -v")
         fi2.Delete()

@@ -30,17 +30,19 @@ Public Class Form1Tests
     Public Sub Dispose() Implements IDisposable.Dispose
         form.Dispose()
         Installer("-r")
-        If File.Exists(Staged) Then File.Delete(Staged) : Directory.Delete(Path.GetDirectoryName(Staged))
+        If File.Exists(Staged) Then Directory.Delete(Path.GetDirectoryName(Staged), True)
     End Sub
 
     Private Shared Sub WriteKeys(ParamArray lines As String())
         File.WriteAllLines(Keys, lines)
     End Sub
 
-    ' Places the driver installer stand-in where the form looks for it, beside the test host.
+    ' Places the driver installer stand-in where the form looks for it, beside the test host, with a
+    ' copy left over from an interrupted run.
     Private Shared Sub Stage()
         Directory.CreateDirectory(Path.GetDirectoryName(Staged))
         File.Copy(Path.Combine(Stubs, "hasp.bin"), Staged)
+        File.Copy(Staged, Path.Combine(Path.GetDirectoryName(Staged), "haspdinst.exe"))
     End Sub
 
     Private Shared Function Pid() As String
