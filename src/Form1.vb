@@ -100,8 +100,6 @@ Public Class Form1
                     connected = connected + 1
                 End If
             Next
-            '一応閉じる
-            wc.Dispose()
 
             If connected = 0 Then
                 DataGridView1.Rows.Add("(HASPが接続されていません。)", "", "", False)
@@ -141,6 +139,9 @@ Public Class Form1
                 End If
             End Try
 
+        Finally
+            '一応閉じる
+            wc.Dispose()
         End Try
     End Sub
 
@@ -370,8 +371,6 @@ Public Class Form1
 
             '結果をポップアップ表示
             MessageBox.Show(message, "HASP Runtime Infomation")
-            '閉じる
-            wc.Dispose()
 
 
         Catch ex As System.Net.WebException
@@ -404,6 +403,9 @@ Public Class Form1
                 End If
             End Try
 
+        Finally
+            '閉じる
+            wc.Dispose()
         End Try
 
     End Sub
