@@ -79,11 +79,11 @@ Public Class Form1
             Dim connected As Integer = 0
             For i As Integer = 0 To haspInfoArray.Length - 1
                 oneDetail = Deserialize(Of HaspInfoDetail)("{" & haspInfoArray(i) & "}")
-                Dim productStrPtr As String = getProductName(oneDetail.vid)
+                Dim productName As String = getProductName(oneDetail.vid)
 
                 'プロダクトがMLLの場合にはエディション名を追加
                 If oneDetail.vid = "112473" Then
-                    productStrPtr = productStrPtr & getEditionName(oneDetail.haspid)
+                    productName = productName & getEditionName(oneDetail.haspid)
                 End If
 
                 ' Entries with an empty configuration get no row and are not counted. If every
@@ -96,7 +96,7 @@ Public Class Form1
                     End If
                     ' The fourth value is the blink checkbox state, and it is checked only when
                     ' bli is "2".
-                    DataGridView1.Rows.Add(oneDetail.vid, productStrPtr, keyIdTemp, oneDetail.bli = "2")
+                    DataGridView1.Rows.Add(oneDetail.vid, productName, keyIdTemp, oneDetail.bli = "2")
                     connected = connected + 1
                 End If
             Next
