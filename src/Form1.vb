@@ -175,10 +175,8 @@ Public Class Form1
             '対象ユーザー用パスワード設定
             '１文字ずつチェックしてセキュアスプリングに追加して行かないといけない
             Dim password As New SecureString
-            Dim cc As String
             For Each c As Char In strPassword.ToCharArray
-                cc = c
-                password.AppendChar(cc)
+                password.AppendChar(c)
             Next
             'プロセスの起動
             myProcInfo.Password = password
