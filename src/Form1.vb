@@ -334,7 +334,7 @@ Public Class Form1
             wc.Headers.Add("Cookie", "hasplmlang=_int_")
             ' Failures are ignored, so the checkbox can differ from the key's actual state.
             Try
-                Dim d As String = wc.DownloadString("http://localhost:1947/_int_/action.html?" + onOffVal + keyId)
+                wc.DownloadString("http://localhost:1947/_int_/action.html?" + onOffVal + keyId)
             Catch ex As Exception
                 '取得エラー時に何もしない
             End Try
